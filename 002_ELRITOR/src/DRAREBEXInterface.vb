@@ -372,7 +372,7 @@ Public Class DRAREBEXInterface
         End If
 
         If txtDRAREBEX_DaysPriortoArrival.Text IsNot Nothing Then
-            Helpers.WriteSetting("DRAREBEX_DaysPriortoArrival", txtDRAREBEX_DaysPriortoArrival.Text.ToString)
+            Helpers.WriteSetting("DRAREBEX_DaysPriorToArrival", txtDRAREBEX_DaysPriortoArrival.Text.ToString)
         End If
 
         'File Page - Server Tab
@@ -404,7 +404,7 @@ Public Class DRAREBEXInterface
             ' The saved config is copied beside this executable as ELRITOR_FileCreate.exe.config,
             ' overwriting any earlier copy. Nothing is copied when this program's own config file
             ' is absent.
-            My.Computer.FileSystem.CopyFile(System.Reflection.Assembly.GetExecutingAssembly.Location + ".config", Reflection.Assembly.GetExecutingAssembly.Location.Substring(0, Reflection.Assembly.GetExecutingAssembly.Location.LastIndexOf("\")) + "\ELRITOR_FileCreate.exe.config", True)
+            My.Computer.FileSystem.CopyFile(System.Reflection.Assembly.GetExecutingAssembly.Location + ".config", Path.Combine(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location), "ELRITOR_FileCreate.exe.config"), True)
             scELRITOR_Service.Refresh()
             If scELRITOR_Service.Status = ServiceProcess.ServiceControllerStatus.Stopped Then
                 cmdStartService.Enabled = True
