@@ -232,6 +232,7 @@ Public Class DRAREBEXInterface
                 End If
             Catch ex As Exception
                 MessageBox.Show("The 'DRAREBEX SELLEVEL File Create' service does not seem to be installed. You may need to uninstall and reinstall the EltaLio Software DRAREBEX SELLEVEL Interface application." & vbCrLf & vbCrLf & "Please contact EltaLio Software Support at (555) 010-0100 for further assistance.", "Service Not Installed", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                boolConfirmExit = True
                 Application.Exit()
                 Exit Sub
             End Try
