@@ -43,10 +43,11 @@ Module Helpers
 
 
     Public Function ReadSetting(ByVal key As String) As String
-        ' Re-reads the section from disk, so values saved by WriteSetting are seen instead of
-        ' cached ones. A missing key returns Nothing.
-        ConfigurationManager.RefreshSection("appSettings")
-        Return ConfigurationManager.AppSettings(key)
+        ' Re-reads the config file from disk, so values saved by WriteSetting are seen instead of
+        ' cached ones (Mono's RefreshSection keeps the values read at start). A missing key
+        ' returns Nothing.
+        Dim setting As KeyValueConfigurationElement = ConfigurationManager.OpenExeConfiguration(Assembly.GetExecutingAssembly().Location).AppSettings.Settings(key)
+        Return If(setting Is Nothing, Nothing, setting.Value)
     End Function
 
     'The following three functions has been added in orderto set configuration settings

@@ -45,6 +45,8 @@ Namespace Global.System.ServiceProcess
             If Status = ServiceControllerStatus.Running Then
                 Throw New InvalidOperationException("An instance of the service is already running.")
             End If
+            ' A lock file left by a service that did not end cleanly would keep mono-service from starting.
+            File.Delete(LockPath)
             Dim info As New ProcessStartInfo("mono-service", String.Format("-d:""{0}"" -l:""{1}"" ""{2}""", AppDomain.CurrentDomain.BaseDirectory, LockPath, ExePath))
             info.UseShellExecute = False
             Process.Start(info).WaitForExit()
