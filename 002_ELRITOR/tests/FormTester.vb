@@ -1,6 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Reflection
+Imports System.Xml.Linq
 
 ''' <summary>
 ''' Drives the interface as a user would: the form as My.Forms makes it, its message boxes
@@ -29,6 +30,17 @@ Module FormTester
     Function UseNewOutputFolder(ByVal form As DRAREBEXInterface) As String
         form.txtFile_Server_OutputFileLocation.Text = Directory.CreateDirectory(NewFolder()).FullName
         Return Path.Combine(form.txtFile_Server_OutputFileLocation.Text, "DRAREBEXPaint.xml")
+    End Function
+
+    ''' <summary>
+    ''' Clicks Send Now on the Frequency tab, where a user finds it, and reads the file it writes.
+    ''' </summary>
+    Function SendNow(ByVal form As DRAREBEXInterface) As XDocument
+        Dim file As String = UseNewOutputFolder(form)
+        form.tabDRAREBEXFile.SelectedIndex = 1
+        form.tabFile_Frequency_EveryXMinutes.SelectedIndex = 1
+        Assert.Empty(AnswerMessageBoxes(Sub() form.cmdSendDRAREBEXFileNow.PerformClick()))
+        Return If(IO.File.Exists(file), XDocument.Load(file), Nothing)
     End Function
 
     ''' <summary>
