@@ -50,10 +50,12 @@ case "${1:-}" in
     data=$(mktemp -d)
     trap 'kill $(jobs -p) 2>/dev/null; rm -rf "$data"' EXIT
     start_database 14333 "$data"
-    mono "$runner" "$root/001_ELRITORFileCreate/tests/bin/Debug/net48/ELRITOR_FileCreate.Tests.dll" -noshadow -parallel none
+    status=0
+    mono "$runner" "$root/001_ELRITORFileCreate/tests/bin/Debug/net48/ELRITOR_FileCreate.Tests.dll" -noshadow -parallel none || status=1
     # The runner is started from the test folder, so that the interface finds its config there.
     xvfb-run -a mono "$root/002_ELRITOR/tests/bin/Debug/net48/xunit.console.exe" \
-      "$root/002_ELRITOR/tests/bin/Debug/net48/ELRITOR.Tests.dll" -noshadow -parallel none
+      "$root/002_ELRITOR/tests/bin/Debug/net48/ELRITOR.Tests.dll" -noshadow -parallel none || status=1
+    exit $status
     ;;
   interface)
     build

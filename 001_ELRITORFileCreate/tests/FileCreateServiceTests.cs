@@ -44,8 +44,8 @@ namespace ELRITOR_FileCreate
         [Fact]
         public void Tick_WritesTheOpenOrdersWithTwoDigitModelYears()
         {
-            Execute("INSERT INTO WorkOrder (EntryNumber, WorkOrderNumber, Arrived, RefinishHours) VALUES (1, 4711, @p0, 2.5)", DateTime.Today);
-            Execute("INSERT INTO Vehicle (WOID, Year, Make) VALUES (1, 7, 'Honda')");
+            Execute("INSERT INTO WorkOrder (EntryNumber, WorkOrderNumber, Arrived, RefinishHours) VALUES (@p0, @p1, @p2, @p3)", 1, 4711, DateTime.Today, 2.5);
+            Execute("INSERT INTO Vehicle (WOID, Year, Make) VALUES (@p0, @p1, @p2)", 1, 7, "Honda");
 
             XDocument file = Tick();
 
@@ -60,8 +60,8 @@ namespace ELRITOR_FileCreate
         [Fact]
         public void Tick_WithNoQualifyingOrder_StillWritesTheFileWithROCountZero()
         {
-            Execute("INSERT INTO WorkOrder (EntryNumber, WorkOrderNumber, Arrived, Closed, RefinishHours) VALUES (1, 4711, @p0, @p0, 2.5)", DateTime.Today);
-            Execute("INSERT INTO Vehicle (WOID, Year) VALUES (1, 2019)");
+            Execute("INSERT INTO WorkOrder (EntryNumber, WorkOrderNumber, Arrived, Closed, RefinishHours) VALUES (@p0, @p1, @p2, @p2, @p3)", 1, 4711, DateTime.Today, 2.5);
+            Execute("INSERT INTO Vehicle (WOID, Year) VALUES (@p0, @p1)", 1, 2019);
 
             XDocument file = Tick();
 

@@ -75,7 +75,7 @@ Public Class ExportTests
         Assert.Equal("3", file.Descendants("ROCount").Single().Value)
         Assert.Equal({"1", "2", "3"}, file.Descendants("RONumber").Select(Function(e) e.Value).OrderBy(Function(n) n))
 
-        Execute("DELETE FROM WorkOrder WHERE WorkOrderNumber IN (1, 2, 3)")
+        Execute("DELETE FROM WorkOrder WHERE WorkOrderNumber <= @p0", 3)
         Assert.Null(SendNow(form))
     End Sub
 

@@ -85,7 +85,9 @@ Module FormTester
     Sub NewShop()
         Execute("DELETE FROM CompanyInfo; DELETE FROM GenLedger; DELETE FROM Vehicle; DELETE FROM WorkOrder")
         Execute("INSERT INTO CompanyInfo (CompanyName, PhoneNumb) VALUES (@p0, @p1)", "Rodeo Body Shop", "(555) 123-4567")
-        Execute("INSERT INTO GenLedger (GLCode, GLRate) VALUES ('BL', 52.5), ('PM', 31), ('RL', 48), ('XX', 99)")
+        For Each ledger In {("BL", 52.5), ("PM", 31.0), ("RL", 48.0), ("XX", 99.0)}
+            Execute("INSERT INTO GenLedger (GLCode, GLRate) VALUES (@p0, @p1)", ledger.Item1, ledger.Item2)
+        Next
     End Sub
 
     ''' <summary>
@@ -95,8 +97,8 @@ Module FormTester
         Static entry As Integer
         entry += 1
         Execute("INSERT INTO WorkOrder (EntryNumber, WorkOrderNumber, RefinishHours, Arrived, Started, ScheduledIn, Closed, Delivered, Completed, BodyHours, ContactLastName, ContactFirstName, InsuranceDescriptionL1, ServiceRep, PaintMaterial, GrandTotal) " &
-                "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, 3, 'Doe', 'Jane', 'Acme Insurance', 'Sam', 45, 1234.5)", entry, number, refinishHours, arrived, started, scheduledIn, closed, delivered, completed)
-        Execute("INSERT INTO Vehicle (WOID, PlateNumber, VIN, Year, Make, Model, PaintCode) VALUES (@p0, 'ABC123', '1HGCM82633A004352', @p1, 'Honda', 'Accord', 'NH578')", entry, year)
+                "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, @p8, @p9, @p10, @p11, @p12, @p13, @p14, @p15)", entry, number, refinishHours, arrived, started, scheduledIn, closed, delivered, completed, 3.0, "Doe", "Jane", "Acme Insurance", "Sam", 45.0, 1234.5)
+        Execute("INSERT INTO Vehicle (WOID, PlateNumber, VIN, Year, Make, Model, PaintCode) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6)", entry, "ABC123", "1HGCM82633A004352", year, "Honda", "Accord", "NH578")
     End Sub
 
 End Module
