@@ -11,7 +11,8 @@ set -euo pipefail
 root=$(cd "$(dirname "$0")" && pwd)
 bin=$root/bin
 sqlserver=$root/stubs/SqlServer/bin/Debug/net10.0/SqlServerStandIn.dll
-runner=$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
+# The interface's test build puts the xunit console runner beside its tests.
+runner=$root/002_ELRITOR/tests/bin/Debug/net48/xunit.console.exe
 # The programs' EventLog entries land as files under eventlog/.
 export MONO_EVENTLOG_TYPE=local:$root/eventlog
 
@@ -53,8 +54,7 @@ case "${1:-}" in
     status=0
     mono "$runner" "$root/001_ELRITORFileCreate/tests/bin/Debug/net48/ELRITOR_FileCreate.Tests.dll" -noshadow -parallel none || status=1
     # The runner is started from the test folder, so that the interface finds its config there.
-    xvfb-run -a mono "$root/002_ELRITOR/tests/bin/Debug/net48/xunit.console.exe" \
-      "$root/002_ELRITOR/tests/bin/Debug/net48/ELRITOR.Tests.dll" -noshadow -parallel none || status=1
+    xvfb-run -a mono "$runner" "$root/002_ELRITOR/tests/bin/Debug/net48/ELRITOR.Tests.dll" -noshadow -parallel none || status=1
     exit $status
     ;;
   interface)
@@ -75,7 +75,7 @@ case "${1:-}" in
     exec dotnet "$sqlserver" --data "$root/data" --schema "$root/database/schema.sql" "${@:2}"
     ;;
   *)
-    sed -n '2,11p' "$0" | sed 's/^# \{0,1\}//'
+    sed -n '2,10p' "$0" | sed 's/^# \{0,1\}//'
     exit 2
     ;;
 esac
