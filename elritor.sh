@@ -75,7 +75,7 @@ case "${1:-}" in
     exec dotnet "$sqlserver" --data "$root/data" --schema "$root/database/schema.sql" "${@:2}"
     ;;
   *)
-    sed -n '2,10p' "$0" | sed 's/^# \{0,1\}//'
+    sed -n '2,9p' "$0" | sed 's/^# \{0,1\}//'
     exit 2
     ;;
 esac
