@@ -13,7 +13,7 @@ namespace SqlServerStandIn
     {
         private const byte SqlBatch = 0x01, Rpc = 0x03, TabularResult = 0x04, Attention = 0x06, Login7 = 0x10, PreLogin = 0x12;
         private const ushort DoneMore = 0x01, DoneError = 0x02, DoneCount = 0x10, DoneAttention = 0x20;
-        private const byte IntN = 0x26, FltN = 0x6D, DateTimeN = 0x6F, BitN = 0x68, NVarChar = 0xE7;
+        private const byte IntN = 0x26, FltN = 0x6D, DateTimeN = 0x6F, NVarChar = 0xE7;
         private static readonly byte[] Collation = { 0x09, 0x04, 0xD0, 0x00, 0x34 };
         private static readonly DateTime SqlEpoch = new DateTime(1900, 1, 1);
 
@@ -225,19 +225,12 @@ namespace SqlServerStandIn
                 case IntN:
                 case FltN:
                 case DateTimeN:
-                case BitN:
                     reader.ReadByte();
                     int length = reader.ReadByte();
                     if (length == 0) return null;
                     if (type == FltN) return length == 4 ? reader.ReadSingle() : reader.ReadDouble();
-                    if (type == DateTimeN)
-                    {
-                        return length == 4
-                            ? SqlEpoch.AddDays(reader.ReadUInt16()).AddMinutes(reader.ReadUInt16())
-                            : SqlEpoch.AddDays(reader.ReadInt32()).AddMilliseconds(Math.Round(reader.ReadUInt32() * 10 / 3.0));
-                    }
-                    if (type == BitN || length == 1) return reader.ReadByte();
-                    return length == 2 ? reader.ReadInt16() : length == 4 ? reader.ReadInt32() : reader.ReadInt64();
+                    if (type == DateTimeN) return SqlEpoch.AddDays(reader.ReadInt32()).AddMilliseconds(Math.Round(reader.ReadUInt32() * 10 / 3.0));
+                    return length == 1 ? reader.ReadByte() : length == 2 ? reader.ReadInt16() : length == 4 ? reader.ReadInt32() : reader.ReadInt64();
                 case NVarChar:
                     ushort maxLength = reader.ReadUInt16();
                     reader.ReadBytes(5);
@@ -343,8 +336,8 @@ namespace SqlServerStandIn
                 size = declared.Contains("BIGINT") ? (byte)8 : (byte)4;
                 return IntN;
             }
-            if (declared.Contains("FLOAT") || declared.Contains("REAL") || declared.Contains("DOUB") || declared.Contains("MONEY") || declared.Contains("DECIMAL") || declared.Contains("NUMERIC")) return FltN;
-            if (declared.Contains("DATE") || declared.Contains("TIME")) return DateTimeN;
+            if (declared.Contains("FLOAT") || declared.Contains("REAL")) return FltN;
+            if (declared.Contains("DATE")) return DateTimeN;
             return NVarChar;
         }
 
