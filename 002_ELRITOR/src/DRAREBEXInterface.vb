@@ -653,6 +653,9 @@ Public Class DRAREBEXInterface
         Else
             If boolConfirmExit = True Then
                 e.Cancel = False
+                ' The tray icon is taken down while the message loop still runs; Mono's NotifyIcon
+                ' finalizer would otherwise do it after the loop ends, and throw or hang there.
+                niDRAREBEXInterface.Visible = False
             Else
                 e.Cancel = True
                 Me.Visible = False

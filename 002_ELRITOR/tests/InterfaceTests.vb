@@ -81,6 +81,10 @@ Public Class InterfaceTests
         form.Close()
         Assert.False(form.Visible)
         Assert.False(form.IsDisposed)
+
+        form.boolConfirmExit = True
+        form.Close()
+        Assert.False(form.niDRAREBEXInterface.Visible)
     End Sub
 
     <Fact>
