@@ -45,7 +45,9 @@ namespace ELRITOR_FileCreate
 
         internal void _fileTimer_Elapsed(object sender, ElapsedEventArgs e)
         {
-            // The file is written even when no order qualifies; it then carries ROCount 0.
+            // The file is written even when no order qualifies; it then carries ROCount 0. A
+            // database error is logged and passed on by fileExport, and the timer drops it, so the
+            // last file stays.
             fileExport _fileExport = new fileExport();
             _fileExport._connectQuery();
             _fileExport._createXMLFile();

@@ -31,6 +31,11 @@ namespace ELRITOR_FileCreate
         {
             XmlDocument doc = loadConfigDocument();
 
+            if (doc == null)
+            {
+                throw new InvalidOperationException("No configuration file found.");
+            }
+
             // retrieve the appsettings node
             XmlNode node = doc.SelectSingleNode("//appSettings");
 
@@ -65,12 +70,19 @@ namespace ELRITOR_FileCreate
             {
                 Exception err = ex;
                 EventLog.WriteEntry("ELRITORLog", "There was an exception in the function, WriteSetting" + "\r\n" + err.Message);
+                throw;
             }
         }
 
         public static void RemoveSetting(string key)
         {
             XmlDocument doc = loadConfigDocument();
+
+            // A missing config file is logged by loadConfigDocument, and holds no key to remove.
+            if (doc == null)
+            {
+                return;
+            }
 
             // retrieve the appsettings node
             XmlNode node = doc.SelectSingleNode("//appSettings");

@@ -44,7 +44,8 @@ namespace ELRITOR_FileCreate
 
         public void Close()
         {
-            _connection.Close();
+            // _connection is null when the connection string could not be parsed.
+            _connection?.Close();
         }
 
         public void Open()
@@ -147,11 +148,19 @@ namespace ELRITOR_FileCreate
             {
                 SqlException err = ex;
                 EventLog.WriteEntry("ELRITORLog", "An error occurred while attempting to open and read frim the Company Info Database." + "\r\n" + err.Message);
+                throw;
             }
             catch (Exception ex)
             {
                 Exception err = ex;
                 EventLog.WriteEntry("ELRITORLog", "An error occurred while attempting to read from the Company Infor database." + "\r\n" + err.Message);
+                throw;
+            }
+            finally
+            {
+                // The connection is closed on every path. An error is passed on, so that no file
+                // is written without the shop's name and rates.
+                _DRAREBEXConnection.Close();
             }
         }
 
@@ -195,11 +204,15 @@ namespace ELRITOR_FileCreate
             {
                 SqlException err = ex;
                 EventLog.WriteEntry("ELRITORLog", "There was an SQL exception while attempting to connect to the database." + "\r\n" + err.Message);
+                _DRAREBEXConnection.Close();
+                throw;
             }
             catch (Exception ex)
             {
                 Exception err = ex;
                 EventLog.WriteEntry("ELRITORLog", "There was an exception while attempting to connect to the database." + "\r\n" + err.Message);
+                _DRAREBEXConnection.Close();
+                throw;
             }
         }
 
@@ -325,12 +338,13 @@ namespace ELRITOR_FileCreate
             finally
             {
                 // The writer is flushed and closed even after an error, so a partly written file
-                // can be left in the output folder.
+                // can be left in the output folder. Closing the connection ends the order reader.
                 if (_PPGXMLFile != null)
                 {
                     _PPGXMLFile.Flush();
                     _PPGXMLFile.Close();
                 }
+                _DRAREBEXConnection.Close();
             }
         }
 
@@ -348,8 +362,7 @@ namespace ELRITOR_FileCreate
                 while (_DRAREBEXDataReader.Read())
                 {
                     // More than 32767 matching rows overflows the short and throws. That exception
-                    // is caught below, logged, and the count becomes 0, so no RO elements are
-                    // written.
+                    // is caught below, logged and passed on, so no file is written.
                     checked
                     {
                         numRos++;
@@ -365,13 +378,14 @@ namespace ELRITOR_FileCreate
             {
                 SqlException err = ex;
                 EventLog.WriteEntry("ELRITORLog", "There was an error while counting the returned records." + "\r\n" + err.Message);
+                throw;
             }
             catch (Exception ex)
             {
                 Exception err = ex;
                 EventLog.WriteEntry("ELRITORLog", "There was an exception while counting the returned records." + "\r\n" + err.Message);
+                throw;
             }
-            return 0;
         }
     }
 }

@@ -55,6 +55,13 @@ namespace ELRITOR_FileCreate
             Assert.Equal("4711", order.Element("RONumber").Value);
             Assert.Equal("2007", order.Element("ModelYear").Value);
             Assert.Equal("Honda", order.Element("MakeDesc").Value);
+
+            // An export closes its connection once the file is written, so that it can run again.
+            fileExport export = new fileExport();
+            export._connectQuery();
+            export._createXMLFile();
+            export._connectQuery();
+            Assert.Equal(1, export.NumberOfWorkOrders_SentInFile);
         }
 
         [Fact]
@@ -68,6 +75,22 @@ namespace ELRITOR_FileCreate
             Assert.Equal("PaintShopInterface", file.Descendants("Message").Single().Value);
             Assert.Equal("0", file.Descendants("ROCount").Single().Value);
             Assert.Empty(file.Descendants("RO"));
+        }
+
+        [Fact]
+        public void Settings_WithoutTheConfigFile_WriteSettingThrows_AndRemoveSettingReturns()
+        {
+            string config = typeof(Helpers).Assembly.Location + ".config";
+            File.Move(config, config + ".away");
+            try
+            {
+                Assert.Throws<InvalidOperationException>(() => Helpers.WriteSetting("DRAREBEX_Name", "DRAREBEX"));
+                Helpers.RemoveSetting("DRAREBEX_Name");
+            }
+            finally
+            {
+                File.Move(config + ".away", config);
+            }
         }
     }
 }
