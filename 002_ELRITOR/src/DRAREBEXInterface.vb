@@ -120,6 +120,7 @@ Public Class DRAREBEXInterface
             ' This is set first so FormClosing lets the form close instead of hiding it.
             boolConfirmExit = True
             Application.Exit()
+            Exit Sub
         End If
 
         Me.Text = "EltaLio Software AutoFocus - DRAREBEX SELLEVEL Interface, Version: " + Application.ProductVersion.ToString
@@ -141,7 +142,7 @@ Public Class DRAREBEXInterface
         If strSetting IsNot Nothing Then
             'Value exists in the config file
             txtDRAREBEX_Name.Text = strSetting
-            Helpers._holdConfigSettings._DRAREBEXShopName = strSetting
+            Helpers._holdConfigSettings._DRAREBEXName = strSetting
         End If
 
         strSetting = Helpers.ReadSetting("DRAREBEX_ShopID")
@@ -422,6 +423,9 @@ Public Class DRAREBEXInterface
             'Stop the Service if running
             scELRITOR_Service.Stop()
             scELRITOR_Service.Refresh()
+            While scELRITOR_Service.Status = ServiceProcess.ServiceControllerStatus.StopPending
+                scELRITOR_Service.Refresh()
+            End While
             If scELRITOR_Service.Status = ServiceProcess.ServiceControllerStatus.Stopped Then
                 cmdStopService.Enabled = False
                 cmdStartService.Enabled = True
@@ -430,6 +434,9 @@ Public Class DRAREBEXInterface
             'Start the Service
             scELRITOR_Service.Start()
             scELRITOR_Service.Refresh()
+            While scELRITOR_Service.Status = ServiceProcess.ServiceControllerStatus.StartPending
+                scELRITOR_Service.Refresh()
+            End While
             If scELRITOR_Service.Status <> ServiceProcess.ServiceControllerStatus.Running Then
                 MessageBox.Show("The EltaLio Software AutoFocus - DRAREBEX SELLEVEL Interface service for these changes did not restart automaticaly." & vbCrLf & "Please restart the service manually by using the ""Start"" button.", "Restart Service", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
@@ -476,12 +483,12 @@ Public Class DRAREBEXInterface
                 Else
                     MessageBox.Show("The connection to the server and database were successful.", "Database Test Successful", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
-
-                sqlConn.Close()
             Catch ex As SqlException
                 MessageBox.Show("There was an SQL error in attempting to connect to the SQL database server." & vbCrLf & ex.Message, "SQL Database Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Catch ex As Exception
                 MessageBox.Show("There was a general exception from attempting to connect to the database." & vbCrLf & ex.Message, "General Exception", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Finally
+                sqlConn.Close()
             End Try
         End If
     End Sub
@@ -495,8 +502,8 @@ Public Class DRAREBEXInterface
                 Case (MsgBoxResult.Yes)
                     Try
                         Directory.CreateDirectory(txtFile_Server_OutputFileLocation.Text)
-                    Catch ioError As IOException
-                        MessageBox.Show("There was an error while attempting to create the output file directory location." & vbCrLf & ioError.Message, "Directory Create Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Catch ex As Exception
+                        MessageBox.Show("There was an error while attempting to create the output file directory location." & vbCrLf & ex.Message, "Directory Create Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     End Try
             End Select
         End If
@@ -529,8 +536,9 @@ Public Class DRAREBEXInterface
 
                 Cursor.Current = Cursors.Default
 
-                cmdStartService.Enabled = False
-                cmdStopService.Enabled = True
+                ' A service that fails while starting falls back to Stopped and can be started again.
+                cmdStopService.Enabled = (scELRITOR_Service.Status = ServiceProcess.ServiceControllerStatus.Running)
+                cmdStartService.Enabled = Not cmdStopService.Enabled
             Catch ex As Exception
                 MessageBox.Show("There was an exception while attempting to start the DRAREBEX SELLEVEL Service." & vbCrLf & ex.Message, "Error While Starting Service", MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Cursor.Current = Cursors.Default
@@ -583,13 +591,18 @@ Public Class DRAREBEXInterface
     ''' on the tray icon.
     ''' </summary>
     Private Sub _createDRAREBEXFile()
-        Dim froc As New fileExport
+        Try
+            Dim froc As New fileExport
 
-        froc._connectQuery()
-        ' No file is written when the query reports zero work orders.
-        If froc.NumberOfWorkOrders_SentInFile > 0 Then
-            froc._createXMLFile()
-        End If
+            froc._connectQuery()
+            ' No file is written when the query reports zero work orders.
+            If froc.NumberOfWorkOrders_SentInFile > 0 Then
+                froc._createXMLFile()
+            End If
+        Catch ex As Exception
+            ' fileExport passes its database errors on; the last file is left as it was.
+            MessageBox.Show("The DRAREBEX file was not created." & vbCrLf & ex.Message, "DRAREBEX File Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try
     End Sub
 
 #End Region

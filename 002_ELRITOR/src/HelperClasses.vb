@@ -34,7 +34,7 @@ Public Class Connection
     End Sub
     Public Sub Close()
         '***** Sub procedure to close the database Connection *****
-        _connection.Close()
+        _connection?.Close()
 
     End Sub
     Public Sub Open()
@@ -118,9 +118,14 @@ Public Class fileExport
             _DRAREBEXConnection.Close()
         Catch exe As SqlException
             MessageBox.Show("An error occurred while attempting to open and read from the Company Info database." & vbNewLine & exe.Message, "Database Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Throw
         Catch ex As Exception
             MessageBox.Show("A general exception has occurred while attempting to read from the Company Info database." & vbNewLine & ex.Message, "General Exception Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-
+            Throw
+        Finally
+            ' The error is passed on, so that no file is written without the shop's name and
+            ' rates, and the connection is not left open.
+            _DRAREBEXConnection.Close()
         End Try
     End Sub
     ''' <summary>
@@ -158,8 +163,10 @@ Public Class fileExport
                 _DRAREBEXDataReader = _DRAREBEXCommand.ExecuteReader()
             End If
         Catch sqlExe As SqlException
+            _DRAREBEXConnection.Close()
             Throw sqlExe
         Catch exe As Exception
+            _DRAREBEXConnection.Close()
             Throw exe
         End Try
 
@@ -255,13 +262,14 @@ Public Class fileExport
             MessageBox.Show("There was a general exception while writing the xml file to the output directory." & ControlChars.NewLine & exe.Message)
         Finally
             ' The writer is flushed and closed even after an error, so a partly written file stays
-            ' on disk.
+            ' on disk. Closing the connection ends the order reader.
             If Not (_PPGXMLFile Is Nothing) Then
                 With _PPGXMLFile
                     .Flush()
                     .Close()
                 End With
             End If
+            _DRAREBEXConnection.Close()
         End Try
     End Sub
     ''' <summary>

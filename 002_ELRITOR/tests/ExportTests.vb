@@ -22,7 +22,7 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub SendNow_WritesTheHeaderShopAndOpenOrdersIntoTheOutputFolder()
+    Public Sub SendNow_WritesTheHeaderShopAndOpenOrdersIntoTheOutputFolder_OrReportsADatabaseError()
         Dim form As DRAREBEXInterface = ShowForm()
         NewShop()
         AddOrder(4711, arrived:=Date.Today)
@@ -37,6 +37,16 @@ Public Class ExportTests
         Assert.Equal("Rodeo Body Shop", file.Descendants("ShopName").Single().Value)
         Assert.Equal("1", file.Descendants("ROCount").Single().Value)
         Assert.Equal("4711", file.Descendants("RONumber").Single().Value)
+
+        ' An export closes its connection once the file is written, so that it can run again.
+        Dim export As New fileExport
+        export._connectQuery()
+        export._createXMLFile()
+        export._connectQuery()
+        Assert.Equal(1, export.NumberOfWorkOrders_SentInFile)
+
+        form.txtFile_Server_DatabaseName.Text = "NoSuchShop"
+        Assert.Equal({"Database Open Error", "Database Error", "DRAREBEX File Error"}, AnswerMessageBoxes(Sub() form.cmdSendDRAREBEXFileNow.PerformClick()))
     End Sub
 
     <Fact>

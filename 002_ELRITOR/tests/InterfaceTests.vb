@@ -12,6 +12,8 @@ Public Class InterfaceTests
         Assert.Equal("sa", form.txtFile_Server_UserName.Text)
         Assert.Equal("paint", form.txtFile_Server_Password.Text)
         Assert.Equal("PaintShopInterface", form.txtDRAREBEX_Message.Text)
+        Assert.Equal("DRAREBEX", Helpers._holdConfigSettings._DRAREBEXName)
+        Assert.Equal(form.txtDRAREBEX_ShopName.Text, Helpers._holdConfigSettings._DRAREBEXShopName)
         Assert.False(form.cmdSaveSettings.Enabled)
         Assert.True(form.cmdStartService.Enabled)
         Assert.False(form.cmdStopService.Enabled)
@@ -54,7 +56,7 @@ Public Class InterfaceTests
     End Sub
 
     <Fact>
-    Public Sub OutputFolder_LeavingTheBoxOnAMissingFolder_CreatesItWhenTheUserSaysYes()
+    Public Sub OutputFolder_LeavingTheBoxOnAMissingFolder_CreatesItWhenTheUserSaysYes_OrReportsWhyItCannot()
         Dim form As DRAREBEXInterface = ShowForm()
         Dim missing As String = NewFolder()
         form.txtFile_Server_OutputFileLocation.Text = missing
@@ -67,6 +69,11 @@ Public Class InterfaceTests
         form.ActiveControl = form.txtFile_Server_OutputFileLocation
         AnswerMessageBoxes(Sub() form.ActiveControl = form.txtFile_Server_ServerName, DialogResult.Yes)
         Assert.True(Directory.Exists(missing))
+
+        form.txtFile_Server_OutputFileLocation.Text = ""
+        form.ActiveControl = form.txtFile_Server_OutputFileLocation
+        captions = AnswerMessageBoxes(Sub() form.ActiveControl = form.txtFile_Server_ServerName, DialogResult.Yes)
+        Assert.Equal({"Directory Does Not Exist", "Directory Create Error"}, captions)
     End Sub
 
     <Fact>
