@@ -29,8 +29,7 @@ namespace ELRITOR_FileCreate
             }
             catch (Exception ex)
             {
-                Exception err = ex;
-                EventLog.WriteEntry("ELRITORLog", "There was an exception while starting the file timer." + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "There was an exception while starting the file timer." + "\r\n" + ex.Message);
                 throw;
             }
         }

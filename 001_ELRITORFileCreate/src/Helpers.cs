@@ -68,8 +68,7 @@ namespace ELRITOR_FileCreate
             }
             catch (Exception ex)
             {
-                Exception err = ex;
-                EventLog.WriteEntry("ELRITORLog", "There was an exception in the function, WriteSetting" + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "There was an exception in the function, WriteSetting" + "\r\n" + ex.Message);
                 throw;
             }
         }
@@ -101,8 +100,7 @@ namespace ELRITOR_FileCreate
             }
             catch (NullReferenceException ex)
             {
-                NullReferenceException err = ex;
-                EventLog.WriteEntry("ELRITORLog", string.Format("The key {0} does not exist.", key) + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", string.Format("The key {0} does not exist.", key) + "\r\n" + ex.Message);
             }
         }
 
@@ -119,8 +117,7 @@ namespace ELRITOR_FileCreate
             }
             catch (System.IO.FileNotFoundException ex)
             {
-                System.IO.FileNotFoundException err = ex;
-                EventLog.WriteEntry("ELRITORLog", "No configuration file found." + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "No configuration file found." + "\r\n" + ex.Message);
             }
             // Callers get null when the config file does not exist.
             return null;

@@ -17,8 +17,6 @@ namespace ELRITOR_FileCreate
 
         public Connection()
         {
-            _connection = null;
-            _connectionString = null;
             // Credentials is appended directly after the catalog name, so the setting must begin
             // with its own ";".
             _connectionString = "Data Source=" + Helpers.ReadSetting("File_Server_ServerName") + "; Initial Catalog=" + Helpers.ReadSetting("File_Server_DatabaseName") + Helpers.ReadSetting("Credentials");
@@ -32,13 +30,11 @@ namespace ELRITOR_FileCreate
             }
             catch (SqlException ex)
             {
-                SqlException err = ex;
-                EventLog.WriteEntry("ELRITORLog", "There was an error while opening the database, " + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "There was an error while opening the database, " + ex.Message);
             }
             catch (Exception ex)
             {
-                Exception err = ex;
-                EventLog.WriteEntry("ELRITORLog", "There was a general exception error while opening the database, " + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "There was a general exception error while opening the database, " + ex.Message);
             }
         }
 
@@ -84,9 +80,6 @@ namespace ELRITOR_FileCreate
         {
             _DRAREBEXConnection = new Connection();
 
-            _DRAREBEXCommand = null;
-            _DRAREBEXDataReader = null;
-            _PPGXMLFile = null;
             try
             {
                 _DRAREBEXCommand = new SqlCommand("SELECT CompanyName, PhoneNumb FROM CompanyInfo", _DRAREBEXConnection._connection);
@@ -146,14 +139,12 @@ namespace ELRITOR_FileCreate
             }
             catch (SqlException ex)
             {
-                SqlException err = ex;
-                EventLog.WriteEntry("ELRITORLog", "An error occurred while attempting to open and read frim the Company Info Database." + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "An error occurred while attempting to open and read frim the Company Info Database." + "\r\n" + ex.Message);
                 throw;
             }
             catch (Exception ex)
             {
-                Exception err = ex;
-                EventLog.WriteEntry("ELRITORLog", "An error occurred while attempting to read from the Company Infor database." + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "An error occurred while attempting to read from the Company Infor database." + "\r\n" + ex.Message);
                 throw;
             }
             finally
@@ -202,15 +193,13 @@ namespace ELRITOR_FileCreate
             }
             catch (SqlException ex)
             {
-                SqlException err = ex;
-                EventLog.WriteEntry("ELRITORLog", "There was an SQL exception while attempting to connect to the database." + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "There was an SQL exception while attempting to connect to the database." + "\r\n" + ex.Message);
                 _DRAREBEXConnection.Close();
                 throw;
             }
             catch (Exception ex)
             {
-                Exception err = ex;
-                EventLog.WriteEntry("ELRITORLog", "There was an exception while attempting to connect to the database." + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "There was an exception while attempting to connect to the database." + "\r\n" + ex.Message);
                 _DRAREBEXConnection.Close();
                 throw;
             }
@@ -223,60 +212,58 @@ namespace ELRITOR_FileCreate
                 // Each run overwrites the same file name in the configured folder.
                 _PPGXMLFile = new XmlTextWriter(Path.Combine(Helpers.ReadSetting("File_Server_OutputFileLocation"), "DRAREBEXPaint.xml"), System.Text.Encoding.UTF8);
 
-                XmlTextWriter _DRAREBEXXmlStream = _PPGXMLFile;
-
-                _DRAREBEXXmlStream.WriteStartDocument();
-                _DRAREBEXXmlStream.WriteComment("This is the DRAREBEX SELLEVEL output file in XML format");
+                _PPGXMLFile.WriteStartDocument();
+                _PPGXMLFile.WriteComment("This is the DRAREBEX SELLEVEL output file in XML format");
                 // Indenting takes effect from this point on, after the declaration and comment
                 // have been written.
-                _DRAREBEXXmlStream.Formatting = Formatting.Indented;
+                _PPGXMLFile.Formatting = Formatting.Indented;
 
-                _DRAREBEXXmlStream.WriteStartElement("DRAREBEX");
-                _DRAREBEXXmlStream.WriteStartElement("Header");
+                _PPGXMLFile.WriteStartElement("DRAREBEX");
+                _PPGXMLFile.WriteStartElement("Header");
 
-                _DRAREBEXXmlStream.WriteStartElement("Protocol");
-                _DRAREBEXXmlStream.WriteElementString("Message", Helpers.ReadSetting("DRAREBEX_Message"));
-                _DRAREBEXXmlStream.WriteElementString("Name", Helpers.ReadSetting("DRAREBEX_Name"));
-                _DRAREBEXXmlStream.WriteElementString("Version", Helpers.ReadSetting("DRAREBEX_Version"));
-                _DRAREBEXXmlStream.WriteEndElement();
+                _PPGXMLFile.WriteStartElement("Protocol");
+                _PPGXMLFile.WriteElementString("Message", Helpers.ReadSetting("DRAREBEX_Message"));
+                _PPGXMLFile.WriteElementString("Name", Helpers.ReadSetting("DRAREBEX_Name"));
+                _PPGXMLFile.WriteElementString("Version", Helpers.ReadSetting("DRAREBEX_Version"));
+                _PPGXMLFile.WriteEndElement();
 
-                _DRAREBEXXmlStream.WriteStartElement("Transaction");
+                _PPGXMLFile.WriteStartElement("Transaction");
                 // The transaction ID is a new upper-case GUID for each file.
-                _DRAREBEXXmlStream.WriteElementString("TransactionID", Strings.UCase(Guid.NewGuid().ToString()));
+                _PPGXMLFile.WriteElementString("TransactionID", Strings.UCase(Guid.NewGuid().ToString()));
                 // The "yyy" pattern still gives a four-digit year for any year of 1000 or later.
-                _DRAREBEXXmlStream.WriteElementString("TransactionDate", DateAndTime.Now.ToString("yyy-MM-ddTHH:mm:ss"));
-                _DRAREBEXXmlStream.WriteEndElement();
+                _PPGXMLFile.WriteElementString("TransactionDate", DateAndTime.Now.ToString("yyy-MM-ddTHH:mm:ss"));
+                _PPGXMLFile.WriteEndElement();
 
-                _DRAREBEXXmlStream.WriteStartElement("Product");
-                _DRAREBEXXmlStream.WriteElementString("Name", Helpers.ReadSetting("DRAREBEX_PartnerName"));
-                _DRAREBEXXmlStream.WriteEndElement();
-                _DRAREBEXXmlStream.WriteEndElement();
+                _PPGXMLFile.WriteStartElement("Product");
+                _PPGXMLFile.WriteElementString("Name", Helpers.ReadSetting("DRAREBEX_PartnerName"));
+                _PPGXMLFile.WriteEndElement();
+                _PPGXMLFile.WriteEndElement();
 
-                _DRAREBEXXmlStream.WriteStartElement("DataInterface");
-                _DRAREBEXXmlStream.WriteStartElement("ROData");
-                _DRAREBEXXmlStream.WriteStartElement("ShopInfo");
-                _DRAREBEXXmlStream.WriteElementString("ShopID", _ShopID);
-                _DRAREBEXXmlStream.WriteElementString("ShopName", _ShopName);
-                _DRAREBEXXmlStream.WriteEndElement();
+                _PPGXMLFile.WriteStartElement("DataInterface");
+                _PPGXMLFile.WriteStartElement("ROData");
+                _PPGXMLFile.WriteStartElement("ShopInfo");
+                _PPGXMLFile.WriteElementString("ShopID", _ShopID);
+                _PPGXMLFile.WriteElementString("ShopName", _ShopName);
+                _PPGXMLFile.WriteEndElement();
 
-                _DRAREBEXXmlStream.WriteStartElement("RepairOrders");
-                _DRAREBEXXmlStream.WriteElementString("ROCount", Conversions.ToString(_NumberOfROsSent));
+                _PPGXMLFile.WriteStartElement("RepairOrders");
+                _PPGXMLFile.WriteElementString("ROCount", Conversions.ToString(_NumberOfROsSent));
                 // With no matching orders, the file still carries the header, the shop info and
                 // ROCount 0.
                 if (_NumberOfROsSent > 0)
                 {
                     while (_DRAREBEXDataReader.Read())
                     {
-                        _DRAREBEXXmlStream.WriteStartElement("RO");
+                        _PPGXMLFile.WriteStartElement("RO");
 
-                        _DRAREBEXXmlStream.WriteElementString("RONumber", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["WorkOrderNumber"], Helpers.ObjectTypes.typeString)));
-                        _DRAREBEXXmlStream.WriteElementString("ROStatus", "Open");
+                        _PPGXMLFile.WriteElementString("RONumber", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["WorkOrderNumber"], Helpers.ObjectTypes.typeString)));
+                        _PPGXMLFile.WriteElementString("ROStatus", "Open");
                         // The name is written as "Last, First". When both parts are null the
                         // result is ", ".
-                        _DRAREBEXXmlStream.WriteElementString("Customer", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["ContactLastName"], Helpers.ObjectTypes.typeString)) + ", " + Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["ContactFirstName"], Helpers.ObjectTypes.typeString)));
-                        _DRAREBEXXmlStream.WriteElementString("ROPainterNotes", "");
-                        _DRAREBEXXmlStream.WriteElementString("LicensePlateNum", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["PlateNumber"], Helpers.ObjectTypes.typeString)));
-                        _DRAREBEXXmlStream.WriteElementString("VIN", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["VIN"], Helpers.ObjectTypes.typeString)));
+                        _PPGXMLFile.WriteElementString("Customer", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["ContactLastName"], Helpers.ObjectTypes.typeString)) + ", " + Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["ContactFirstName"], Helpers.ObjectTypes.typeString)));
+                        _PPGXMLFile.WriteElementString("ROPainterNotes", "");
+                        _PPGXMLFile.WriteElementString("LicensePlateNum", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["PlateNumber"], Helpers.ObjectTypes.typeString)));
+                        _PPGXMLFile.WriteElementString("VIN", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["VIN"], Helpers.ObjectTypes.typeString)));
                         if (_DRAREBEXDataReader["Year"].ToString().Length < 4 && _DRAREBEXDataReader["Year"].ToString().Length > 0)
                         {
                             // A year of one to three characters is read as a two-digit year, with
@@ -284,56 +271,52 @@ namespace ELRITOR_FileCreate
                             // Four-character years and empty values are written as they are.
                             if (Operators.ConditionalCompareObjectGreater(Helpers.CheckDBNull(_DRAREBEXDataReader["Year"], Helpers.ObjectTypes.typeInterger), 30, false))
                             {
-                                _DRAREBEXXmlStream.WriteElementString("ModelYear", "19" + Conversions.ToInteger(Helpers.CheckDBNull(_DRAREBEXDataReader["Year"], Helpers.ObjectTypes.typeInterger)).ToString("00"));
+                                _PPGXMLFile.WriteElementString("ModelYear", "19" + Conversions.ToInteger(Helpers.CheckDBNull(_DRAREBEXDataReader["Year"], Helpers.ObjectTypes.typeInterger)).ToString("00"));
                             }
                             else
                             {
-                                _DRAREBEXXmlStream.WriteElementString("ModelYear", "20" + Conversions.ToInteger(Helpers.CheckDBNull(_DRAREBEXDataReader["Year"], Helpers.ObjectTypes.typeInterger)).ToString("00"));
+                                _PPGXMLFile.WriteElementString("ModelYear", "20" + Conversions.ToInteger(Helpers.CheckDBNull(_DRAREBEXDataReader["Year"], Helpers.ObjectTypes.typeInterger)).ToString("00"));
                             }
                         }
                         else
                         {
-                            _DRAREBEXXmlStream.WriteElementString("ModelYear", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["Year"], Helpers.ObjectTypes.typeInterger)));
+                            _PPGXMLFile.WriteElementString("ModelYear", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["Year"], Helpers.ObjectTypes.typeInterger)));
                         }
-                        _DRAREBEXXmlStream.WriteElementString("MakeDesc", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["Make"], Helpers.ObjectTypes.typeString)));
-                        _DRAREBEXXmlStream.WriteElementString("ModelName", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["Model"], Helpers.ObjectTypes.typeString)));
-                        _DRAREBEXXmlStream.WriteElementString("OEMColorCode", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["PaintCode"], Helpers.ObjectTypes.typeString)));
+                        _PPGXMLFile.WriteElementString("MakeDesc", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["Make"], Helpers.ObjectTypes.typeString)));
+                        _PPGXMLFile.WriteElementString("ModelName", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["Model"], Helpers.ObjectTypes.typeString)));
+                        _PPGXMLFile.WriteElementString("OEMColorCode", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["PaintCode"], Helpers.ObjectTypes.typeString)));
                         // The "#.0" format drops a leading zero, so 0 gives ".0" and 2.5 gives
                         // "2.5". The "#0.00" format gives "0.00" for zero.
-                        _DRAREBEXXmlStream.WriteElementString("RefinishLaborHours", Conversions.ToSingle(Helpers.CheckDBNull(_DRAREBEXDataReader["RefinishHours"], Helpers.ObjectTypes.typeSingle)).ToString("#.0"));
-                        _DRAREBEXXmlStream.WriteElementString("InsuranceCompanyName", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["InsuranceDescriptionL1"], Helpers.ObjectTypes.typeString)));
-                        _DRAREBEXXmlStream.WriteElementString("EstimatorName", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["ServiceRep"], Helpers.ObjectTypes.typeString)));
-                        _DRAREBEXXmlStream.WriteElementString("PaintMaterialsRevenue", Conversions.ToSingle(Helpers.CheckDBNull(_DRAREBEXDataReader["PaintMaterial"], Helpers.ObjectTypes.typeSingle)).ToString("#0.00"));
-                        _DRAREBEXXmlStream.WriteElementString("PaintMaterialsRate", Conversions.ToSingle(Helpers.CheckDBNull(_PaintMaterialRate, Helpers.ObjectTypes.typeSingle)).ToString("#0.00"));
-                        _DRAREBEXXmlStream.WriteElementString("BodyHours", Conversions.ToSingle(Helpers.CheckDBNull(_DRAREBEXDataReader["BodyHours"], Helpers.ObjectTypes.typeSingle)).ToString("#.0"));
-                        _DRAREBEXXmlStream.WriteElementString("BodyLaborRate", Conversions.ToSingle(Helpers.CheckDBNull(_BodyLaborRate, Helpers.ObjectTypes.typeSingle)).ToString("#0.00"));
-                        _DRAREBEXXmlStream.WriteElementString("TotalCostOfRepairs", Conversions.ToSingle(Helpers.CheckDBNull(_DRAREBEXDataReader["GrandTotal"], Helpers.ObjectTypes.typeSingle)).ToString("#0.00"));
+                        _PPGXMLFile.WriteElementString("RefinishLaborHours", Conversions.ToSingle(Helpers.CheckDBNull(_DRAREBEXDataReader["RefinishHours"], Helpers.ObjectTypes.typeSingle)).ToString("#.0"));
+                        _PPGXMLFile.WriteElementString("InsuranceCompanyName", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["InsuranceDescriptionL1"], Helpers.ObjectTypes.typeString)));
+                        _PPGXMLFile.WriteElementString("EstimatorName", Conversions.ToString(Helpers.CheckDBNull(_DRAREBEXDataReader["ServiceRep"], Helpers.ObjectTypes.typeString)));
+                        _PPGXMLFile.WriteElementString("PaintMaterialsRevenue", Conversions.ToSingle(Helpers.CheckDBNull(_DRAREBEXDataReader["PaintMaterial"], Helpers.ObjectTypes.typeSingle)).ToString("#0.00"));
+                        _PPGXMLFile.WriteElementString("PaintMaterialsRate", Conversions.ToSingle(Helpers.CheckDBNull(_PaintMaterialRate, Helpers.ObjectTypes.typeSingle)).ToString("#0.00"));
+                        _PPGXMLFile.WriteElementString("BodyHours", Conversions.ToSingle(Helpers.CheckDBNull(_DRAREBEXDataReader["BodyHours"], Helpers.ObjectTypes.typeSingle)).ToString("#.0"));
+                        _PPGXMLFile.WriteElementString("BodyLaborRate", Conversions.ToSingle(Helpers.CheckDBNull(_BodyLaborRate, Helpers.ObjectTypes.typeSingle)).ToString("#0.00"));
+                        _PPGXMLFile.WriteElementString("TotalCostOfRepairs", Conversions.ToSingle(Helpers.CheckDBNull(_DRAREBEXDataReader["GrandTotal"], Helpers.ObjectTypes.typeSingle)).ToString("#0.00"));
 
-                        _DRAREBEXXmlStream.WriteEndElement();
+                        _PPGXMLFile.WriteEndElement();
                     }
                 }
                 // These closing calls pair with RepairOrders, ROData, DataInterface and DRAREBEX, in
                 // that order.
-                _DRAREBEXXmlStream.WriteEndElement();
+                _PPGXMLFile.WriteEndElement();
 
-                _DRAREBEXXmlStream.WriteEndElement();
-                _DRAREBEXXmlStream.WriteEndElement();
+                _PPGXMLFile.WriteEndElement();
+                _PPGXMLFile.WriteEndElement();
 
-                _DRAREBEXXmlStream.WriteEndElement();
+                _PPGXMLFile.WriteEndElement();
 
-                _DRAREBEXXmlStream.WriteEndDocument();
-
-                _DRAREBEXXmlStream = null;
+                _PPGXMLFile.WriteEndDocument();
             }
             catch (XmlException ex)
             {
-                XmlException err = ex;
-                EventLog.WriteEntry("ELRITORLog", "There was an XML exception while writing the xml file to the output directory." + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "There was an XML exception while writing the xml file to the output directory." + "\r\n" + ex.Message);
             }
             catch (Exception ex)
             {
-                Exception err = ex;
-                EventLog.WriteEntry("ELRITORLog", "There was a general exception while writing the xml file to the output directory." + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "There was a general exception while writing the xml file to the output directory." + "\r\n" + ex.Message);
             }
             finally
             {
@@ -376,14 +359,12 @@ namespace ELRITOR_FileCreate
             }
             catch (SqlException ex)
             {
-                SqlException err = ex;
-                EventLog.WriteEntry("ELRITORLog", "There was an error while counting the returned records." + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "There was an error while counting the returned records." + "\r\n" + ex.Message);
                 throw;
             }
             catch (Exception ex)
             {
-                Exception err = ex;
-                EventLog.WriteEntry("ELRITORLog", "There was an exception while counting the returned records." + "\r\n" + err.Message);
+                EventLog.WriteEntry("ELRITORLog", "There was an exception while counting the returned records." + "\r\n" + ex.Message);
                 throw;
             }
         }
