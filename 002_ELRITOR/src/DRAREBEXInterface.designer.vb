@@ -39,7 +39,7 @@ Partial Class DRAREBEXInterface
         Me.txtDRAREBEX_ShopName = New System.Windows.Forms.TextBox
         Me.Label6 = New System.Windows.Forms.Label
         Me._File = New System.Windows.Forms.TabPage
-        Me.tabFile_Frequency_EveryXMinutes = New System.Windows.Forms.TabControl
+        Me.tabFile_ServerFrequency = New System.Windows.Forms.TabControl
         Me._Server = New System.Windows.Forms.TabPage
         Me.txtFile_Server_Password = New System.Windows.Forms.TextBox
         Me.Label13 = New System.Windows.Forms.Label
@@ -73,7 +73,7 @@ Partial Class DRAREBEXInterface
         Me.tabDRAREBEXFile.SuspendLayout()
         Me._DRAREBEX.SuspendLayout()
         Me._File.SuspendLayout()
-        Me.tabFile_Frequency_EveryXMinutes.SuspendLayout()
+        Me.tabFile_ServerFrequency.SuspendLayout()
         Me._Server.SuspendLayout()
         Me._Frequency.SuspendLayout()
         Me.GroupBox2.SuspendLayout()
@@ -244,7 +244,7 @@ Partial Class DRAREBEXInterface
         '
         '_File
         '
-        Me._File.Controls.Add(Me.tabFile_Frequency_EveryXMinutes)
+        Me._File.Controls.Add(Me.tabFile_ServerFrequency)
         Me._File.Location = New System.Drawing.Point(4, 22)
         Me._File.Name = "_File"
         Me._File.Padding = New System.Windows.Forms.Padding(3)
@@ -253,15 +253,15 @@ Partial Class DRAREBEXInterface
         Me._File.Text = "File"
         Me._File.UseVisualStyleBackColor = True
         '
-        'tabFile_Frequency_EveryXMinutes
+        'tabFile_ServerFrequency
         '
-        Me.tabFile_Frequency_EveryXMinutes.Controls.Add(Me._Server)
-        Me.tabFile_Frequency_EveryXMinutes.Controls.Add(Me._Frequency)
-        Me.tabFile_Frequency_EveryXMinutes.Location = New System.Drawing.Point(17, 14)
-        Me.tabFile_Frequency_EveryXMinutes.Name = "tabFile_Frequency_EveryXMinutes"
-        Me.tabFile_Frequency_EveryXMinutes.SelectedIndex = 0
-        Me.tabFile_Frequency_EveryXMinutes.Size = New System.Drawing.Size(549, 142)
-        Me.tabFile_Frequency_EveryXMinutes.TabIndex = 0
+        Me.tabFile_ServerFrequency.Controls.Add(Me._Server)
+        Me.tabFile_ServerFrequency.Controls.Add(Me._Frequency)
+        Me.tabFile_ServerFrequency.Location = New System.Drawing.Point(17, 14)
+        Me.tabFile_ServerFrequency.Name = "tabFile_ServerFrequency"
+        Me.tabFile_ServerFrequency.SelectedIndex = 0
+        Me.tabFile_ServerFrequency.Size = New System.Drawing.Size(549, 142)
+        Me.tabFile_ServerFrequency.TabIndex = 0
         '
         '_Server
         '
@@ -543,7 +543,7 @@ Partial Class DRAREBEXInterface
         Me._DRAREBEX.ResumeLayout(False)
         Me._DRAREBEX.PerformLayout()
         Me._File.ResumeLayout(False)
-        Me.tabFile_Frequency_EveryXMinutes.ResumeLayout(False)
+        Me.tabFile_ServerFrequency.ResumeLayout(False)
         Me._Server.ResumeLayout(False)
         Me._Server.PerformLayout()
         Me._Frequency.ResumeLayout(False)
@@ -557,7 +557,7 @@ Partial Class DRAREBEXInterface
     Friend WithEvents tabDRAREBEXFile As System.Windows.Forms.TabControl
     Friend WithEvents _DRAREBEX As System.Windows.Forms.TabPage
     Friend WithEvents _File As System.Windows.Forms.TabPage
-    Friend WithEvents tabFile_Frequency_EveryXMinutes As System.Windows.Forms.TabControl
+    Friend WithEvents tabFile_ServerFrequency As System.Windows.Forms.TabControl
     Friend WithEvents _Server As System.Windows.Forms.TabPage
     Friend WithEvents _Frequency As System.Windows.Forms.TabPage
     Friend WithEvents cmdSaveSettings As System.Windows.Forms.Button

@@ -72,8 +72,8 @@ Public Class DRAREBEXInterface
     ''' Index 0 is the Server tab and 1 is the Frequency tab, following the order the pages are
     ''' added in the designer.
     ''' </summary>
-    Private Sub tabFile_ServerFrequency_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tabFile_Frequency_EveryXMinutes.SelectedIndexChanged
-        Select Case (tabFile_Frequency_EveryXMinutes.SelectedIndex())
+    Private Sub tabFile_ServerFrequency_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tabFile_ServerFrequency.SelectedIndexChanged
+        Select Case (tabFile_ServerFrequency.SelectedIndex())
             Case (0)
                 txtFile_Server_ServerName.Focus()
             Case (1)
@@ -90,7 +90,7 @@ Public Class DRAREBEXInterface
             Case (0)
                 txtDRAREBEX_ShopName.Focus()
             Case (1)
-                Select Case (tabFile_Frequency_EveryXMinutes.SelectedIndex())
+                Select Case (tabFile_ServerFrequency.SelectedIndex())
                     Case (0)
                         txtFile_Server_ServerName.Focus()
                     Case (1)
@@ -126,8 +126,6 @@ Public Class DRAREBEXInterface
         Me.Text = "EltaLio Software AutoFocus - DRAREBEX SELLEVEL Interface, Version: " + Application.ProductVersion.ToString
 
         boolConfigFileExists = My.Computer.FileSystem.FileExists(System.IO.Path.Combine(Application.StartupPath, "DRAREBEX-SELLEVEL.exe.config"))
-
-        strSetting = Nothing
 
         'Read the settings from the config file.
         strSetting = Helpers.ReadSetting("DRAREBEX_ShopName")
@@ -499,7 +497,7 @@ Public Class DRAREBEXInterface
         If boolFileExists = False Then
             ' Only Yes acts, and No or Cancel leave the typed path without creating a directory.
             Select Case MessageBox.Show("Directory, " & txtFile_Server_OutputFileLocation.Text & " does not exist. Do you want to create it?", "Directory Does Not Exist", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
-                Case (MsgBoxResult.Yes)
+                Case (DialogResult.Yes)
                     Try
                         Directory.CreateDirectory(txtFile_Server_OutputFileLocation.Text)
                     Catch ex As Exception
@@ -616,16 +614,16 @@ Public Class DRAREBEXInterface
         ' ClickedItem.ToString returns the item Text including the & mnemonic, so these literals
         ' must match the designer Text exactly.
         If x = "Re&quest DRAREBEX File" Then
-            Dim ff As New NotifyCreate
-            ff.Show()
+            Dim frmN As New NotifyCreate
+            frmN.Show()
             ' DoEvents lets the notice form paint before the thread sleeps. Here the five-second
             ' wait comes before the export, while on double-click it comes after.
             Application.DoEvents()
             System.Threading.Thread.Sleep(5000)
             _createDRAREBEXFile()
-            ff.Hide()
-            ff.Close()
-            ff = Nothing
+            frmN.Hide()
+            frmN.Close()
+            frmN = Nothing
         ElseIf x = "&Restore" Then
             TopLevel = True
             Me.Visible = True
@@ -639,9 +637,7 @@ Public Class DRAREBEXInterface
 
     Private Sub niDRAREBEXInterface_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles niDRAREBEXInterface.DoubleClick
         Dim frmN As New NotifyCreate
-        Dim timerout As Short
 
-        timerout = 0
         frmN.Show()
         Application.DoEvents()
 

@@ -38,7 +38,7 @@ Module FormTester
     Function SendNow(ByVal form As DRAREBEXInterface) As XDocument
         Dim file As String = UseNewOutputFolder(form)
         form.tabDRAREBEXFile.SelectedIndex = 1
-        form.tabFile_Frequency_EveryXMinutes.SelectedIndex = 1
+        form.tabFile_ServerFrequency.SelectedIndex = 1
         Assert.Empty(AnswerMessageBoxes(Sub() form.cmdSendDRAREBEXFileNow.PerformClick()))
         Return If(IO.File.Exists(file), XDocument.Load(file), Nothing)
     End Function
