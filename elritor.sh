@@ -12,7 +12,7 @@ root=$(cd "$(dirname "$0")" && pwd)
 bin=$root/bin
 sqlserver=$root/stubs/SqlServer/bin/Debug/net10.0/SqlServerStandIn.dll
 # The interface's test build puts the xunit console runner beside its tests.
-runner=$root/002_ELRITOR/tests/bin/Debug/net48/xunit.console.exe
+runner=$root/ELRITOR/tests/bin/Debug/net48/xunit.console.exe
 # The programs' EventLog entries land as files under eventlog/.
 export MONO_EVENTLOG_TYPE=local:$root/eventlog
 
@@ -29,7 +29,7 @@ install() {
 
 build() {
   install
-  for project in 002_ELRITOR/src/ELRITOR.vbproj 001_ELRITORFileCreate/src/ELRITOR_FileCreate.csproj stubs/SqlServer/SqlServer.csproj "$@"; do
+  for project in ELRITOR/src/ELRITOR.vbproj ELRITOR_FileCreate/src/ELRITOR_FileCreate.csproj stubs/SqlServer/SqlServer.csproj "$@"; do
     dotnet build --nologo -v q "$root/$project"
   done
 }
@@ -47,14 +47,14 @@ start_database() {
 
 case "${1:-}" in
   test)
-    build 001_ELRITORFileCreate/tests/ELRITOR_FileCreate.Tests.csproj 002_ELRITOR/tests/ELRITOR.Tests.vbproj
+    build ELRITOR_FileCreate/tests/ELRITOR_FileCreate.Tests.csproj ELRITOR/tests/ELRITOR.Tests.vbproj
     data=$(mktemp -d)
     trap 'kill $(jobs -p) 2>/dev/null; rm -rf "$data"' EXIT
     start_database 14333 "$data"
     status=0
-    mono "$runner" "$root/001_ELRITORFileCreate/tests/bin/Debug/net48/ELRITOR_FileCreate.Tests.dll" -noshadow -parallel none || status=1
+    mono "$runner" "$root/ELRITOR_FileCreate/tests/bin/Debug/net48/ELRITOR_FileCreate.Tests.dll" -noshadow -parallel none || status=1
     # The runner is started from the test folder, so that the interface finds its config there.
-    xvfb-run -a mono "$runner" "$root/002_ELRITOR/tests/bin/Debug/net48/ELRITOR.Tests.dll" -noshadow -parallel none || status=1
+    xvfb-run -a mono "$runner" "$root/ELRITOR/tests/bin/Debug/net48/ELRITOR.Tests.dll" -noshadow -parallel none || status=1
     exit $status
     ;;
   interface)
