@@ -534,7 +534,8 @@ Public Class DRAREBEXInterface
 
                 Cursor.Current = Cursors.Default
 
-                ' A service that fails while starting falls back to Stopped and can be started again.
+                ' A service that fails while starting falls back to Stopped and can be started
+                ' again.
                 cmdStopService.Enabled = (scELRITOR_Service.Status = ServiceProcess.ServiceControllerStatus.Running)
                 cmdStartService.Enabled = Not cmdStopService.Enabled
             Catch ex As Exception

@@ -267,8 +267,8 @@ namespace ELRITOR_FileCreate
                         if (_DRAREBEXDataReader["Year"].ToString().Length < 4 && _DRAREBEXDataReader["Year"].ToString().Length > 0)
                         {
                             // A year of one to three characters is read as a two-digit year, with
-                            // 30 as the pivot: 45 becomes "1945", 12 becomes "2012" and 7 becomes "2007".
-                            // Four-character years and empty values are written as they are.
+                            // 30 as the pivot: 45 becomes "1945", 12 becomes "2012" and 7 becomes
+                            // "2007". Four-character years and empty values are written as they are.
                             if (Operators.ConditionalCompareObjectGreater(Helpers.CheckDBNull(_DRAREBEXDataReader["Year"], Helpers.ObjectTypes.typeInterger), 30, false))
                             {
                                 _PPGXMLFile.WriteElementString("ModelYear", "19" + Conversions.ToInteger(Helpers.CheckDBNull(_DRAREBEXDataReader["Year"], Helpers.ObjectTypes.typeInterger)).ToString("00"));
